@@ -283,6 +283,7 @@ CR_AlteraChaveAtivacao_Erro:
             Exit Sub
         End If
         mDset = Nothing
+        mNroRegs = 0
         '---Monta o SQL
         lSql = "SELECT E.* "
         lSql = lSql & " FROM EMPRESA E "
@@ -675,7 +676,7 @@ Finaliza:
         mempTipoEmpresa = IIf(IsDBNull(mDset("empTipoEmpresa").Value), "", mDset("empTipoEmpresa").Value)
         mempCodEmpresaMae = IIf(IsDBNull(mDset("empCodEmpresaMae").Value), "", mDset("empCodEmpresaMae").Value)
         mempChaveAtivacao = IIf(IsDBNull(mDset("empNroLicenca").Value), 0, mDset("empNroLicenca").Value)
-
+        mNroRegs = mNroRegs + 1
 
         mRetorno = 0
 Finaliza:
