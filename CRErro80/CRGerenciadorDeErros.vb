@@ -21,7 +21,7 @@ Public Class CRGerenciadorDeErros
         Dim lTexto As String = pTexto
 
         If pTipo = 1 Then
-            If Not mMensagens.TryGetValue(pNumero, lTexto) Then lTexto = "Erro não catalogado"
+            mMensagens.TryGetValue(pNumero, lTexto)
             If pTexto <> "" Then lTexto = lTexto & vbCrLf & pTexto
         End If
         Console.Error.WriteLine("Erro " & pNumero & " (" & pOnde & "): " & lTexto)

@@ -56,6 +56,13 @@ Public Class CRGerenciadorEmpresasTests
         Return lEmp
     End Function
 
+    Private Function SalvaComLogotipo(ByVal pImagem As Byte()) As CRGerenciadorEmpresas
+        Dim lArq = Path.Combine(mTmpPath, "logo.bmp")
+        File.WriteAllBytes(lArq, pImagem)
+        SalvaComLogotipo = Salva("001", "Matriz", "001", 1)
+        SalvaComLogotipo.CR_InsereLogotipo(lArq)
+    End Function
+
     Private Function Valor(ByVal pSql As String) As Object
         Dim lDset = mCnx.Execute(pSql)
         Return If(lDset.EOF, Nothing, lDset("v").Value)
@@ -173,10 +180,7 @@ Public Class CRGerenciadorEmpresasTests
 
     '---Job 8
     <Fact> Public Sub BuscaLogotipo_GravaOArquivoDaEstacao()
-        Dim lArq = Path.Combine(mTmpPath, "logo.bmp")
-        File.WriteAllBytes(lArq, {66, 77, 5, 0, 255})
-        Dim lEmp = Salva("001", "Matriz", "001", 1)
-        lEmp.CR_InsereLogotipo(lArq)
+        Dim lEmp = SalvaComLogotipo({66, 77, 5, 0, 255})
         Dim lTmp = lEmp.CR_BuscaLogotipo()
         Assert.EndsWith("L3001.tmp", lTmp)
         Assert.Equal(New Byte() {66, 77, 5, 0, 255}, File.ReadAllBytes(lTmp))
@@ -209,10 +213,7 @@ Public Class CRGerenciadorEmpresasTests
 
     '---Job 10
     <Fact> Public Sub Dispose_ApagaOsLogotiposDaEstacao()
-        Dim lArq = Path.Combine(mTmpPath, "logo.bmp")
-        File.WriteAllBytes(lArq, {1, 2, 3})
-        Dim lEmp = Salva("001", "Matriz", "001", 1)
-        lEmp.CR_InsereLogotipo(lArq)
+        Dim lEmp = SalvaComLogotipo({1, 2, 3})
         Dim lTmp = lEmp.CR_BuscaLogotipo()
         Dim lOutraEstacao = Path.Combine(mTmpPath, "L4001.tmp")
         File.WriteAllBytes(lOutraEstacao, {1})

@@ -33,7 +33,7 @@ Public Class Connection
 
     ''' <summary>Runs CommandText and gives back its rows (none for UPDATE, INSERT or DELETE).</summary>
     Public Function Execute(ByVal CommandText As String, Optional ByRef RecordsAffected As Object = Nothing, Optional ByVal Options As Integer = -1) As Recordset
-        Using lCmd As New NpgsqlCommand(CommandText, mCnx)
+        Using lCmd As New NpgsqlCommand(CommandText)
             Return Executa(lCmd, RecordsAffected)
         End Using
     End Function
