@@ -31,7 +31,6 @@ Public Class CRSql
         Dim lPos As Integer, lFim As Integer, lNum As Integer
 
         mMsgErro = ""
-        lPos = 0
         Do While lPos < pSql.Length
             If pSql(lPos) = "$"c AndAlso lPos + 1 < pSql.Length AndAlso pSql(lPos + 1) = "["c Then
                 lFim = pSql.IndexOf("]"c, lPos + 2)
@@ -48,7 +47,7 @@ Public Class CRSql
                 Do While lNum < pSql.Length AndAlso Char.IsDigit(pSql(lNum))
                     lNum += 1
                 Loop
-                If lNum > lPos + 1 AndAlso Char.IsDigit(pSql(lNum - 1)) Then
+                If Char.IsDigit(pSql(lNum - 1)) Then
                     lSql.Append(pSql.Substring(lPos + 1, lNum - lPos - 1))
                     lPos = lNum
                 Else
