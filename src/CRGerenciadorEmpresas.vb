@@ -171,7 +171,7 @@
 
         '---Base de empresa é a para identificar se for holding Única
         '   ou Múltiplas holdings
-        mDset = Nothing
+        lDset = Nothing
         lSql = "SELECT COUNT(empCodEmpresa) AS C"
         lSql = lSql & " FROM EMPRESA"
         ' A company counts as a holding when its own code equals its parent code, so this counts
@@ -610,6 +610,8 @@ CR_BuscaLogotipo_Erro:
                 lImagem = My.Computer.FileSystem.ReadAllBytes(pNomeArq)
                 lTamImg = lImagem.Length
             Catch lExeption As Exception
+                oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: CR_InsereLogotipo", 0)
+                GoTo Finaliza
             End Try
             ' Logos above 64000 bytes are refused with message 834, and the function returns
             ' False.

@@ -166,6 +166,7 @@ Public Class CRGerenciadorEmpresasTests
         Assert.True(lEmp.CR_InsereLogotipo(lArq))
         File.WriteAllBytes(lArq, {9, 8, 7, 6})
         Assert.True(lEmp.CR_InsereLogotipo(lArq))
+        Assert.False(lEmp.CR_InsereLogotipo(Path.Combine(mTmpPath, "falta.bmp")))
         Assert.Equal(New Byte() {9, 8, 7, 6}, Valor("SELECT Imagem AS v FROM EMPRESA_LOGOTIPO WHERE CodEmpresa='001'"))
         Assert.Equal(1L, Valor("SELECT COUNT(*) AS v FROM EMPRESA_LOGOTIPO"))
     End Sub
