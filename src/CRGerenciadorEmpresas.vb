@@ -704,7 +704,7 @@ sMoveDados_Erro:
     ''' ran.
     ''' </summary>
     Private Function fSetEmpDescritor(ByVal pCodEmp As String) As Boolean
-        On Error GoTo CR14_Erro
+        On Error GoTo fSetEmpDescritor_Erro
 
         Dim lSql As String = "SELECT * FROM PARAMETRO_INSTALACAO "
         Dim lDset As ADODB.Recordset
@@ -832,7 +832,7 @@ Finaliza:
         Exit Function
 
 
-CR14_Erro:
+fSetEmpDescritor_Erro:
         oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: fSetEmpDescritor", 0)
         Resume Finaliza
     End Function
