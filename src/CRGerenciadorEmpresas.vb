@@ -95,7 +95,6 @@
             CR_BDConexao = mCnx
         End Get
         Set(ByVal Value As ADODB.Connection)
-            mCnx = New ADODB.Connection
             mCnx = Value
             ' Assigning a connection also sets mTotalSet to True, so CR_TotalSet must be set after
             ' CR_BDConexao for a single-record search to take effect.
@@ -176,7 +175,7 @@
         lSql = lSql & " FROM EMPRESA"
         ' A company counts as a holding when its own code equals its parent code, so this counts
         ' the holdings.
-        lSql = lSql & " WHERE empCodEmpresa" & "=" & "empCodEmpresaMae"
+        lSql = lSql & " WHERE empCodEmpresa=empCodEmpresaMae"
         With oSql
             bOk = .CR_Traduz(lSql, False)
             If bOk Then
@@ -547,7 +546,7 @@ CR_Salva_Erro:
         '---Arquivo foi encontrado
         lBuffer = lDset("Imagem").Value
         '---Monta o path temporário
-        lArqTmp = mTmpPath & "L" & CInt(mNroEstacao) & mempCodEmpresa & ".tmp"
+        lArqTmp = mTmpPath & "L" & mNroEstacao & mempCodEmpresa & ".tmp"
         '---Delete o arquivo se existir
         If Dir(lArqTmp) <> "" Then
             ' The file name is the temp path, "L", the station number and the company code;
@@ -609,7 +608,7 @@ CR_BuscaLogotipo_Erro:
                 ' Reached only with a non-empty name; an empty name returns False with no message.
                 lImagem = My.Computer.FileSystem.ReadAllBytes(pNomeArq)
                 lTamImg = lImagem.Length
-            Catch lExeption As Exception
+            Catch
                 oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: CR_InsereLogotipo", 0)
                 GoTo Finaliza
             End Try
@@ -751,7 +750,7 @@ sMoveDados_Erro:
         End If
 
         lSql = "SELECT * FROM EMPRESA_DESCRITOR"
-        lSql = lSql & " WHERE dcrCodEmpresa =" & "$[" & pCodEmp & "]"
+        lSql = lSql & " WHERE dcrCodEmpresa =$[" & pCodEmp & "]"
         With oSql
             If .CR_Traduz(lSql, False) Then
                 lDset = mCnx.Execute(.CR_SQLGerado, , 0)
@@ -894,7 +893,7 @@ fSetEmpDescritor_Erro:
         On Error Resume Next
         Dim lArqTmp As String
         '---apaga o arquivo da foto caso exista
-        lArqTmp = mTmpPath & "L" & CInt(mNroEstacao) & "*.tmp"
+        lArqTmp = mTmpPath & "L" & mNroEstacao & "*.tmp"
         ' Deletes every logo file of this station, whatever the company code, matching the names
         ' built in CR_BuscaLogotipo. Errors are ignored.
         If Dir(lArqTmp) <> "" Then
