@@ -15,7 +15,8 @@ Public Class CRGerenciadorDeErros
 
     ''' <summary>
     ''' Shows message pNumero. With pTipo 1 the text is the product's message for that number,
-    ''' followed by pTexto when one is given; with pTipo 0 it is pTexto. pEstilo changes nothing.
+    ''' followed by pTexto when one is given; with pTipo 0 it is pTexto. pEstilo, a message box
+    ''' style such as vbCritical, changes nothing.
     ''' </summary>
     Public Sub CR_ExibeErros(ByVal pNumero As Integer, ByVal pTexto As String, ByVal pEstilo As Integer, ByVal pOnde As String, ByVal pTipo As Short)
         Dim lTexto As String = pTexto

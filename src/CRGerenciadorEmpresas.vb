@@ -181,7 +181,7 @@
             If bOk Then
                 lDset = mCnx.Execute(.CR_SQLGerado, , 0)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: CR_HoldingUnica", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: CR_HoldingUnica", 0)
                 CR_HoldingUnica = -1
                 GoTo Finaliza
             End If
@@ -202,7 +202,7 @@ Finaliza:
 
 
 CR_HoldingUnica_Erro:
-        oErr.CR_TrataErros(Err.Number, Err.Description, 16, "Método: CR_HoldingUnica")
+        oErr.CR_TrataErros(Err.Number, Err.Description, vbCritical, "Método: CR_HoldingUnica")
         CR_HoldingUnica = -1
         Resume Finaliza
 
@@ -241,7 +241,7 @@ CR_HoldingUnica_Erro:
             If bOk Then
                 mCnx.Execute(.CR_SQLGerado, , -1)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: CR_AlteraChaveAtivacao", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: CR_AlteraChaveAtivacao", 0)
                 mRetorno = 2
                 Exit Sub
             End If
@@ -254,7 +254,7 @@ Finaliza:
 
 
 CR_AlteraChaveAtivacao_Erro:
-        oErr.CR_TrataErros(Err.Number, Err.Description, 16, "Método: CR_AlteraChaveAtivacao")
+        oErr.CR_TrataErros(Err.Number, Err.Description, vbCritical, "Método: CR_AlteraChaveAtivacao")
         mRetorno = 2
         Resume Finaliza
 
@@ -298,7 +298,7 @@ CR_AlteraChaveAtivacao_Erro:
             If bOk Then
                 mDset = mCnx.Execute(.CR_SQLGerado, , 0)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: CR_BuscaEmpresas", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: CR_BuscaEmpresas", 0)
                 mRetorno = 2
                 Exit Sub
             End If
@@ -317,7 +317,7 @@ Finaliza:
 
 
 CR_BuscaEmpresas_Erro:
-        oErr.CR_TrataErros(Err.Number, Err.Description, 16, "Método: CR_BuscaEmpresas")
+        oErr.CR_TrataErros(Err.Number, Err.Description, vbCritical, "Método: CR_BuscaEmpresas")
         mRetorno = 2
         GoTo Finaliza
 
@@ -351,7 +351,7 @@ CR_BuscaEmpresas_Erro:
             If bOk Then
                 lDset = mCnx.Execute(.CR_SQLGerado, , 0)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: CR_CadastroVazio", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: CR_CadastroVazio", 0)
                 CR_CadastroVazio = -1
                 GoTo Finaliza
             End If
@@ -369,7 +369,7 @@ Finaliza:
 
 
 CR_CadastroVazio_Erro:
-        oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: CR_CadastroVazio", 0)
+        oErr.CR_ExibeErros(Err.Number, Err.Description, vbCritical, "Método: CR_CadastroVazio", 0)
         CR_CadastroVazio = -1
         Resume Finaliza
     End Function
@@ -408,7 +408,7 @@ CR_CadastroVazio_Erro:
             If bOk Then
                 lDset = mCnx.Execute(.CR_SQLGerado, , 0)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: CR_Salva", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: CR_Salva", 0)
                 mRetorno = 2
                 GoTo Finaliza
             End If
@@ -421,7 +421,7 @@ CR_CadastroVazio_Erro:
                 lInsere = 1
                 GoTo PreencheSql
             Else
-                oErr.CR_ExibeErros(45, "", 16, "Método: CR_Salva", 1)
+                oErr.CR_ExibeErros(45, "", vbCritical, "Método: CR_Salva", 1)
                 mRetorno = 2
                 Exit Sub
             End If
@@ -430,7 +430,7 @@ CR_CadastroVazio_Erro:
                 '--FLAG DE ALTERAÇÃO
                 lInsere = 0
             Else
-                oErr.CR_ExibeErros(45, "", 16, "Método: CR_Salva", 1)
+                oErr.CR_ExibeErros(45, "", vbCritical, "Método: CR_Salva", 1)
                 mRetorno = 2
                 Exit Sub
             End If
@@ -465,7 +465,7 @@ PreencheSql:
             If bOk Then
                 mCnx.Execute(.CR_SQLGerado, , -1)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: CR_Salva", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: CR_Salva", 0)
                 mRetorno = 2
                 Exit Sub
             End If
@@ -480,7 +480,7 @@ Finaliza:
 
 
 CR_Salva_Erro:
-        oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: CR_Salva", 0)
+        oErr.CR_ExibeErros(Err.Number, Err.Description, vbCritical, "Método: CR_Salva", 0)
         mRetorno = 2
         Resume Finaliza
         Resume
@@ -511,11 +511,11 @@ CR_Salva_Erro:
         End If
 
         If mempCodEmpresa = "" Then
-            oErr.CR_ExibeErros(557, "", 16, "Método: CR_BuscaLogotipo", 1)
+            oErr.CR_ExibeErros(557, "", vbCritical, "Método: CR_BuscaLogotipo", 1)
             GoTo Finaliza
         End If
         If Trim(mTmpPath) = "" Then
-            oErr.CR_ExibeErros(1036, "", 16, "Método: CR_BuscaLogotipo", 1)
+            oErr.CR_ExibeErros(1036, "", vbCritical, "Método: CR_BuscaLogotipo", 1)
             GoTo Finaliza
         End If
         '---Acerta a estrutura do path para o arquivo
@@ -532,7 +532,7 @@ CR_Salva_Erro:
             If bOK Then
                 lDset = mCnx.Execute(.CR_SQLGerado, , 1)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: CR_BuscaLogotipo", 1)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: CR_BuscaLogotipo", 1)
                 GoTo Finaliza
             End If
         End With
@@ -572,7 +572,7 @@ Finaliza:
 
 
 CR_BuscaLogotipo_Erro:
-        oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: CR_BuscaLogotipo", 0)
+        oErr.CR_ExibeErros(Err.Number, Err.Description, vbCritical, "Método: CR_BuscaLogotipo", 0)
         CR_BuscaLogotipo = ""
         Resume Finaliza
 
@@ -598,7 +598,7 @@ CR_BuscaLogotipo_Erro:
             GoTo Finaliza
         End If
         If mempCodEmpresa = "" Then
-            oErr.CR_ExibeErros(557, "", 16, "Método: CR_InsereLogotipo", 1)
+            oErr.CR_ExibeErros(557, "", vbCritical, "Método: CR_InsereLogotipo", 1)
             GoTo Finaliza
         End If
         '---Busca o tamanho da imagem já que gerou com sucesso
@@ -609,13 +609,13 @@ CR_BuscaLogotipo_Erro:
                 lImagem = My.Computer.FileSystem.ReadAllBytes(pNomeArq)
                 lTamImg = lImagem.Length
             Catch
-                oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: CR_InsereLogotipo", 0)
+                oErr.CR_ExibeErros(Err.Number, Err.Description, vbCritical, "Método: CR_InsereLogotipo", 0)
                 GoTo Finaliza
             End Try
             ' Logos above 64000 bytes are refused with message 834, and the function returns
             ' False.
             If lTamImg > 64000 Then
-                oErr.CR_ExibeErros(834, "", 16, "Método: CR_InsereLogotipo", 1)
+                oErr.CR_ExibeErros(834, "", vbCritical, "Método: CR_InsereLogotipo", 1)
             Else
                 VBLibrary.VB6Methods.DoEvents6()
                 lCmd = New ADODB.Command
@@ -685,7 +685,7 @@ Finaliza:
 
 
 sMoveDados_Erro:
-        oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: MoveDados", 0)
+        oErr.CR_ExibeErros(Err.Number, Err.Description, vbCritical, "Método: MoveDados", 0)
         mRetorno = 2
         GoTo Finaliza
 
@@ -718,7 +718,7 @@ sMoveDados_Erro:
             If .CR_Traduz(lSql, False) Then
                 lDset = mCnx.Execute(.CR_SQLGerado, , 0)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: fSetEmpDescritor", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: fSetEmpDescritor", 0)
                 GoTo Finaliza
             End If
         End With
@@ -755,7 +755,7 @@ sMoveDados_Erro:
             If .CR_Traduz(lSql, False) Then
                 lDset = mCnx.Execute(.CR_SQLGerado, , 0)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: fSetEmpDescritor", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: fSetEmpDescritor", 0)
                 GoTo Finaliza
             End If
         End With
@@ -818,7 +818,7 @@ sMoveDados_Erro:
             If .CR_Traduz(lSql, False) Then
                 mCnx.Execute(.CR_SQLGerado, , -1)
             Else
-                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: fSetEmpDescritor", 0)
+                oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, vbCritical, "Método: fSetEmpDescritor", 0)
                 GoTo Finaliza
             End If
         End With
@@ -832,7 +832,7 @@ Finaliza:
 
 
 fSetEmpDescritor_Erro:
-        oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Método: fSetEmpDescritor", 0)
+        oErr.CR_ExibeErros(Err.Number, Err.Description, vbCritical, "Método: fSetEmpDescritor", 0)
         Resume Finaliza
     End Function
 
@@ -842,13 +842,13 @@ fSetEmpDescritor_Erro:
     Private Function fConectado(ByVal pOnde As String) As Boolean
         fConectado = False
         If mCnx Is Nothing Then
-            oErr.CR_ExibeErros(1002, "", 16, pOnde, 1)
+            oErr.CR_ExibeErros(1002, "", vbCritical, pOnde, 1)
             Exit Function
         End If
         ' Only checks that a connection object exists and a database class was chosen; it does not
         ' open or test the connection.
         If mTipoBanco = -1 Then
-            oErr.CR_ExibeErros(1020, "", 16, pOnde, 1)
+            oErr.CR_ExibeErros(1020, "", vbCritical, pOnde, 1)
             Exit Function
         End If
         fConectado = True
