@@ -4,7 +4,7 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Each job of CRGerenciadorEmpresas as its callers use it, against the PostgreSQL of setup.sh
+''' Each method of CRGerenciadorEmpresas as its callers use it, against the PostgreSQL of setup.sh
 ''' (CR_CONEXAO). The tables are emptied before each test; messages are read off standard error.
 ''' </summary>
 Public Class CRGerenciadorEmpresasTests
@@ -68,7 +68,7 @@ Public Class CRGerenciadorEmpresasTests
         Return If(lDset.EOF, Nothing, lDset("v").Value)
     End Function
 
-    '---Job 1: without a connection or a database class no method reaches the database
+    '---Without a connection or a database class no method reaches the database
     <Fact> Public Sub SemConexaoOuClasse_Exibe1002e1020()
         Dim lEmp As New CRGerenciadorEmpresas
         lEmp.CR_BuscaEmpresas()
@@ -81,14 +81,12 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Contains("Erro 1020", mErros.ToString())
     End Sub
 
-    '---Job 2
     <Fact> Public Sub CadastroVazio_ZeroSemLinhasUmComLinhas()
         Assert.Equal(0S, NovoGerenciador().CR_CadastroVazio())
         Salva("001", "Matriz", "001", 1)
         Assert.Equal(1S, NovoGerenciador().CR_CadastroVazio())
     End Sub
 
-    '---Job 3
     <Fact> Public Sub Salva_IncluiAlteraEGravaDescritor()
         Assert.Equal(0S, Salva("001", "Matriz", "001", 1).CR_Retorno)
         Assert.Equal("000", Valor("SELECT dcrCodEmpLotac AS v FROM EMPRESA_DESCRITOR WHERE dcrCodEmpresa='001'"))
@@ -113,7 +111,6 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Equal("D'Ávila 50% Ltda", Busca("001").CR_RazaoSocial)
     End Sub
 
-    '---Job 4
     <Fact> Public Sub BuscaEmpresas_ListaTodasEmOrdem()
         Salva("003", "Terceira", "001", 1)
         Salva("001", "Primeira", "001", 1)
@@ -138,7 +135,6 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Equal(0, lEmp.CR_NroRegistros)
     End Sub
 
-    '---Job 5
     <Fact> Public Sub HoldingUnica_UmaOuVarias()
         Salva("001", "Holding", "001", 1)
         Salva("002", "Filial", "001", 1)
@@ -147,7 +143,6 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Equal(1S, NovoGerenciador().CR_HoldingUnica())
     End Sub
 
-    '---Job 6
     <Fact> Public Sub AlteraChaveAtivacao_GravaNaEmpresaCorrente()
         Salva("001", "Matriz", "001", 1)
         Salva("002", "Filial", "001", 1)
@@ -158,7 +153,6 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Equal(0, Busca("001").CR_ChaveAtivacao)
     End Sub
 
-    '---Job 7
     <Fact> Public Sub InsereLogotipo_GravaOArquivoNaEmpresa()
         Dim lArq = Path.Combine(mTmpPath, "logo.bmp")
         File.WriteAllBytes(lArq, {1, 2, 3})
@@ -179,7 +173,6 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Null(Valor("SELECT CodEmpresa AS v FROM EMPRESA_LOGOTIPO"))
     End Sub
 
-    '---Job 8
     <Fact> Public Sub BuscaLogotipo_GravaOArquivoDaEstacao()
         Dim lEmp = SalvaComLogotipo({66, 77, 5, 0, 255})
         Dim lTmp = lEmp.CR_BuscaLogotipo()
@@ -199,7 +192,6 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Contains("Erro 1036", mErros.ToString())
     End Sub
 
-    '---Job 9
     <Fact> Public Sub GeraDescritor_SegueOsParametrosERegrava()
         mCnx.Execute("INSERT INTO PARAMETRO_INSTALACAO VALUES (1, '1'), (2, '0')")
         Assert.True(NovoGerenciador().CR_GeraDescritor("001"))
@@ -212,7 +204,6 @@ Public Class CRGerenciadorEmpresasTests
         Assert.Equal(1L, Valor("SELECT COUNT(*) AS v FROM EMPRESA_DESCRITOR"))
     End Sub
 
-    '---Job 10
     <Fact> Public Sub Dispose_ApagaOsLogotiposDaEstacao()
         Dim lEmp = SalvaComLogotipo({1, 2, 3})
         Dim lTmp = lEmp.CR_BuscaLogotipo()
