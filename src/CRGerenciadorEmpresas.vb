@@ -170,7 +170,6 @@
 
         '---Base de empresa é a para identificar se for holding Única
         '   ou Múltiplas holdings
-        lDset = Nothing
         lSql = "SELECT COUNT(empCodEmpresa) AS C"
         lSql = lSql & " FROM EMPRESA"
         ' A company counts as a holding when its own code equals its parent code, so this counts
